@@ -16,6 +16,8 @@ Public Class Form1
 #Region "Zmienne moduł formy"
     Public pom_TYP_PLIKU As String = ""
     Dim WartosciParagonów
+    Public k1, k2, k3, k4, k5, k6, k7, k8 As String
+    Public demo As Boolean
 #End Region
 
     Public Sub New()
@@ -173,6 +175,70 @@ Public Class Form1
             JK_Progres_Ukryj(JK_Progres)
 
         End If
+
+    End Sub
+
+    Private Sub oo()
+
+        ' kolumny pominięte w zapytaniu (puste w ustawieniach) są dodawane jako puste, a puste wiersze usuwane
+        For i = 1 To 8
+            If Not _DataTable.Columns.Contains("#K" & i) Then _DataTable.Columns.Add("#K" & i)
+        Next
+        For Each r As DataRow In _DataTable.Select()
+            If r.ItemArray.All(Function(v) v.ToString.Trim = "") Then r.Delete()
+        Next
+        _DataTable.AcceptChanges()
+
+    End Sub
+
+    Private Function Zapytanie(tekst As String, tr As OdbcTransaction, ParamArray wartosci() As Object) As Object
+        Using c As New OdbcCommand(tekst, _Connection, tr)
+            For Each w In wartosci
+                c.Parameters.AddWithValue("?", w)
+            Next
+            Return c.ExecuteScalar()
+        End Using
+    End Function
+
+    Private Sub Zapisz_PLIK()
+
+        JK_Progres_Pokaz_Center_Form(Me, JK_Progres)
+        Dim tr As OdbcTransaction = _Connection.BeginTransaction()
+        Dim n As Integer = 0
+
+        Try
+            For Each r As DataRow In _DataTable.Rows
+                n += 1
+                TSL_Status.Text = "Import pozycji " & n & " z " & _DataTable.Rows.Count
+                SS_Dolny.Refresh()
+
+                Dim nip As String = r("#K1").ToString.Replace("-", "").Replace(" ", "")
+                Dim id As Object = Nothing
+                If CheckBox1.Checked And nip <> "" Then
+                    Const szukaj As String = "SELECT Knt_KntId FROM CDN.Kontrahenci WHERE REPLACE(REPLACE(Knt_Nip, '-', ''), ' ', '') = ?"
+                    id = Zapytanie(szukaj, tr, nip)
+                    If id Is Nothing And RadioButton1.Checked Then
+                        Zapytanie("INSERT INTO CDN.Kontrahenci (Knt_Kod, Knt_Nip, Knt_Nazwa1, Knt_Adres) VALUES (?, ?, ?, ?)", tr, nip, r("#K1"), r("#K2"), r("#K5"))
+                        id = Zapytanie(szukaj, tr, nip)
+                    End If
+                End If
+                If id Is Nothing Then id = Zapytanie("SELECT Knt_KntId FROM CDN.Kontrahenci WHERE Knt_Kod = ?", tr, "!NIEOKREŚLONY!")
+
+                Zapytanie("INSERT INTO CDN.VatNag (VaN_Dokument, VaN_DataWys, VaN_Termin, VaN_PodmiotID, VaN_RazemNetto, VaN_RazemVAT, VaN_RazemBrutto) VALUES (?, ?, ?, ?, ?, ?, ?)", tr,
+                          r("#K3"), r("#K4"), If(r("#K8").ToString = "", DBNull.Value, r("#K8")), id, CDec(r("#K6")), CDec(r("#K7")) - CDec(r("#K6")), CDec(r("#K7")))
+            Next
+            tr.Commit()
+
+            TSL_Status.Text = "Zaimportowano dokumentów: " & n
+            Button_Zapisz.Enabled = False
+
+        Catch ex As Exception
+            tr.Rollback()
+            JK_Progres_Ukryj(JK_Progres)
+            JK_Komunikat(_Tlo._Color_Blue, _Ikona._Krytyk, "Błąd", "Pozycja " & n & ": " & ex.Message, "", _Button_Ikona._OK, "", _Button_Ikona._Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona._Brak, Nothing)
+        End Try
+
+        JK_Progres_Ukryj(JK_Progres)
 
     End Sub
 

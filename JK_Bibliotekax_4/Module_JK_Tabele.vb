@@ -1,0 +1,3 @@
+Public Module Module_JK_Tabele
+    Public _DataTable As New DataTable
+End Module
