@@ -5,6 +5,7 @@ Public Class Testy
     Private ReadOnly Formy As New List(Of Form1)
 
     Public Sub New()
+        ' settings start from their defaults (they are kept under the running program's name, the test host's here)
         Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\JK", False)
         For Each baza In {"CDN_Firma_Demo", "CDN_Druga_Firma"}
             Tekst(baza, "DELETE FROM CDN.VatNag; DELETE FROM CDN.Kontrahenci WHERE Knt_Kod <> '!NIEOKREŚLONY!'")
