@@ -150,12 +150,14 @@ Public Class Form1
 
                 Dim adapter As OleDbDataAdapter = New OleDbDataAdapter(command)
 
-                adapter.Fill(_DataTable)
-
-                adapter.Dispose()
-                command.Dispose()
-                con.Close()
-                con.Dispose()
+                Try
+                    adapter.Fill(_DataTable)
+                Finally
+                    adapter.Dispose()
+                    command.Dispose()
+                    con.Close()
+                    con.Dispose()
+                End Try
 
                 oo()
 
