@@ -159,7 +159,7 @@ Public Class Form1
                     con.Dispose()
                 End Try
 
-                oo()
+                Uporzadkuj_DataTable()
 
                 Button_Zapisz.Text = "Rozpocznij import, liczba pozycji dokumentów: " & _DataTable.Rows.Count
                 Button_Zapisz.Refresh()
@@ -180,7 +180,7 @@ Public Class Form1
 
     End Sub
 
-    Private Sub oo()
+    Private Sub Uporzadkuj_DataTable()
 
         ' kolumny pominięte w zapytaniu (puste w ustawieniach) są dodawane jako puste, a puste wiersze usuwane
         For i = 1 To 8
