@@ -119,7 +119,6 @@ Public Class Form1
 
             Try
 
-                Dim plik As String = OpenFileDialog1.FileName
                 _DataTable = New DataTable
 
                 ' HDR=Yes treats the first sheet row as headers, so the configured column names
@@ -142,7 +141,7 @@ Public Class Form1
                 ' The demo version limits the read to the first ten rows. The "$" suffix is how
                 ' the Excel provider names a worksheet. If every column name is blank, the SELECT
                 ' has no columns and the error lands in the Catch below.
-                x = "SELECT " & IIf(demo, " TOP  10 ", "") & x & "    FROM [" & Rejestr_Odczytaj("Nazwa arkusza", False).ToString.Trim & "$] "
+                x = "SELECT " & IIf(demo, " TOP  10 ", "") & x & "    FROM [" & Rejestr_Odczytaj("Nazwa arkusza", False).Trim & "$] "
 
                 Dim con As OleDbConnection = New OleDbConnection(strConnectionString)
                 con.Open()
