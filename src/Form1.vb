@@ -125,27 +125,27 @@ Public Class Form1
                 ' must match those header cells. IMEX=1 reads mixed-type columns as text.
                 Dim strConnectionString As String = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & OpenFileDialog1.FileName & ";Extended Properties=" & Chr(34) & "Excel 12.0;HDR=Yes;IMEX=1" & Chr(34) & ";"
 
-                Dim x As String = ""
+                Dim sql As String = ""
 
                 ' Columns configured as blank are left out of the query. Each included column gets
                 ' a fixed alias (#K1..#K8), whatever its header text.
-                If k1.Trim <> "" Then x = JK_Czy_Puste(x, " , ", True) & " [" & k1 & "] as [#K1]"
-                If k2.Trim <> "" Then x = JK_Czy_Puste(x, " , ", True) & " [" & k2 & "] as [#K2]"
-                If k3.Trim <> "" Then x = JK_Czy_Puste(x, " , ", True) & " [" & k3 & "] as [#K3]"
-                If k4.Trim <> "" Then x = JK_Czy_Puste(x, " , ", True) & " [" & k4 & "] as [#K4]"
-                If k5.Trim <> "" Then x = JK_Czy_Puste(x, " , ", True) & " [" & k5 & "] as [#K5]"
-                If k6.Trim <> "" Then x = JK_Czy_Puste(x, " , ", True) & " [" & k6 & "] as [#K6]"
-                If k7.Trim <> "" Then x = JK_Czy_Puste(x, " , ", True) & " [" & k7 & "] as [#K7]"
-                If k8.Trim <> "" Then x = JK_Czy_Puste(x, " , ", True) & " [" & k8 & "] as [#K8]"
+                If k1.Trim <> "" Then sql = JK_Czy_Puste(sql, " , ", True) & " [" & k1 & "] as [#K1]"
+                If k2.Trim <> "" Then sql = JK_Czy_Puste(sql, " , ", True) & " [" & k2 & "] as [#K2]"
+                If k3.Trim <> "" Then sql = JK_Czy_Puste(sql, " , ", True) & " [" & k3 & "] as [#K3]"
+                If k4.Trim <> "" Then sql = JK_Czy_Puste(sql, " , ", True) & " [" & k4 & "] as [#K4]"
+                If k5.Trim <> "" Then sql = JK_Czy_Puste(sql, " , ", True) & " [" & k5 & "] as [#K5]"
+                If k6.Trim <> "" Then sql = JK_Czy_Puste(sql, " , ", True) & " [" & k6 & "] as [#K6]"
+                If k7.Trim <> "" Then sql = JK_Czy_Puste(sql, " , ", True) & " [" & k7 & "] as [#K7]"
+                If k8.Trim <> "" Then sql = JK_Czy_Puste(sql, " , ", True) & " [" & k8 & "] as [#K8]"
 
                 ' The demo version limits the read to the first ten rows. The "$" suffix is how
                 ' the Excel provider names a worksheet. If every column name is blank, the SELECT
                 ' has no columns and the error lands in the Catch below.
-                x = "SELECT " & IIf(demo, " TOP  10 ", "") & x & "    FROM [" & Rejestr_Odczytaj("Nazwa arkusza", False).Trim & "$] "
+                sql = "SELECT " & IIf(demo, " TOP  10 ", "") & sql & "    FROM [" & Rejestr_Odczytaj("Nazwa arkusza", False).Trim & "$] "
 
                 Dim con As OleDbConnection = New OleDbConnection(strConnectionString)
                 con.Open()
-                Dim command As New OleDbCommand(x, con)
+                Dim command As New OleDbCommand(sql, con)
 
                 Dim adapter As OleDbDataAdapter = New OleDbDataAdapter(command)
 
